@@ -38,6 +38,10 @@ Namespace UI
             window.Controls.Add(ActiveView)
             window.Controls.Add(strip)
             window.MainMenuStrip = strip
+            ' Closing the main window closes the windows it owns first, and ends the program even
+            ' from inside a tool's loop of DoEvents.
+            AddHandler window.FormClosing, Sub() Array.ForEach(window.OwnedForms, Sub(f) f.Close())
+            AddHandler window.FormClosed, Sub() Application.Exit()
             ThisApplication.TopWindow = window
             MainUI = Me
         End Sub
