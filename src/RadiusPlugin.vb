@@ -40,7 +40,7 @@ Public Class RadiusPlugin
 
 
         ' running blocks a second tool window while ClicAPoint is still looping.
-        If AssertOnePolySelected() And Not running Then
+        If Not running AndAlso AssertOnePolySelected() Then
             running = True
             Dim main As New RadiusPluginMain
             ThisApplication.TopWindow.AddOwnedForm(main)
@@ -50,7 +50,7 @@ Public Class RadiusPlugin
             ClicAPoint()
             main.Close()
             running = False
-        Else
+        ElseIf Not running Then
             MsgBox(Util.TextTranslation.Translate("You must select a polyline and only one"))
         End If
     End Sub

@@ -116,14 +116,16 @@ Module Host
         GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View, {e})
     End Sub
 
-    ''' <summary>Picks the menu entry and returns the message shown, after closing its box.</summary>
+    ''' <summary>Picks the menu entry and returns the message shown, after closing its box; Nothing if none shows.</summary>
     Function Refusal() As String
         Dim message As String = Nothing
         ThisApplication.TopWindow.BeginInvoke(New Action(Sub()
             Dim box As Form = Application.OpenForms.Cast(Of Form).Last()
+            Dim text As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If text Is Nothing Then Return
             box.Close()
             box.BeginInvoke(New Action(Sub() Return)) ' wakes its loop
-            message = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+            message = CStr(text.GetValue(box))
         End Sub))
         CamBamUI.MainUI.Menus.mnuPlugins.DropDownItems(0).PerformClick()
         Return message

@@ -17,17 +17,21 @@ Public Class PluginTests
     End Sub
 
     <Fact>
-    Sub StartOpensTheOwnedToolWindowAndRefusesASecondStart()
+    Sub StartOpensTheOwnedToolWindowAndASecondStartKeepsItsPolyline()
         OnHost(Sub()
-            Dim owner As Form = Nothing, again As String = Nothing
+            Dim owner As Form = Nothing, again As String = "none"
             UseTool(Sub()
                 owner = Tool().Owner
+                View.Selection.Clear()
+                Program.Load("20,0 30,0 30,10")
                 again = Refusal()
+                ClickAt(30, 0)
                 PressEsc()
             End Sub, "0,0 10,0 10,10")
             Assert.Same(ThisApplication.TopWindow, owner)
             Assert.StartsWith("Click the nodes", RadiusPlugin.em.Prompt)
-            Assert.Equal(Refused, again)
+            Assert.Null(again)
+            Assert.Equal("open 20,0,0 30,0,0 30,10,0", Program.Describe(View.CADFile.Entities(1)))
             Assert.Null(Tool())
         End Sub)
     End Sub
