@@ -127,7 +127,7 @@ Public Class RadiusPlugin
         Catch ex As Exception
             ThisApplication.AddLogMessage(4, "Polyline not found, maybe deleted ?")
             em.ReturnCancel()
-            Return 0
+            Return -1
         End Try
         Dim pt1 As New PointF(0.0F, 0.0F)
         Dim pt2 As New PointF(5.0F, 0.0F)

@@ -61,6 +61,7 @@ Module Host
     ''' </summary>
     Function UseTool(ByVal steps As Action, ByVal ParamArray drawing As String()) As Polyline
         Draw(drawing)
+        Dim first As Polyline = View.CADFile.Entities.Cast(Of Polyline).FirstOrDefault()
         Dim failure As Exception = Nothing
         ThisApplication.TopWindow.BeginInvoke(New Action(Sub()
             Try
@@ -72,7 +73,7 @@ Module Host
         End Sub))
         CamBamUI.MainUI.Menus.mnuPlugins.DropDownItems(0).PerformClick()
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
-        Return View.CADFile.Entities.Cast(Of Polyline).FirstOrDefault()
+        Return first
     End Function
 
     ''' <summary>

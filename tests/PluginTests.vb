@@ -114,16 +114,20 @@ Public Class PluginTests
     End Sub
 
     <Fact>
-    Sub EscAndClosingTheToolWindowEachEndTheTool()
+    Sub EscClosingTheToolWindowAndADeletedPolylineEachEndTheTool()
         OnHost(Sub()
-            For Each finish As Action In {New Action(AddressOf PressEsc), Sub() Tool().Close()}
+            Dim deleted As Action = Sub()
+                                        Draw()
+                                        ClickAt(0, 0)
+                                    End Sub
+            For Each finish As Action In {New Action(AddressOf PressEsc), Sub() Tool().Close(), deleted}
                 Dim pl As Polyline = UseTool(Sub()
                     SetSize(2)
                     finish()
-                End Sub, "0,0 10,0 10,10")
+                End Sub, "closed 0,0 10,0 10,10")
                 Assert.Null(Tool())
                 ClickAt(10, 0)
-                Assert.Equal("open 0,0,0 10,0,0 10,10,0", Program.Describe(pl))
+                Assert.Equal("closed 0,0,0 10,0,0 10,10,0", Program.Describe(pl))
             Next
         End Sub)
     End Sub

@@ -78,7 +78,9 @@ Namespace UI
             Return Selection.Contains(e)
         End Function
 
+        ''' <summary>Adds the entity to the selection; one no longer in the drawing can't be selected.</summary>
         Public Overloads Sub [Select](ByVal e As Entity)
+            If Not CADFile.Entities.Contains(e) Then Throw New ArgumentException("not in the drawing")
             Selection.Add(e)
             Invalidate()
         End Sub
