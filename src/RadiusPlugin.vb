@@ -173,7 +173,7 @@ Public Class RadiusPlugin
             If node = 0 Then
                 Return False
             End If
-            If node >= CInt((p.Points.Count - 1)) Then
+            If node >= p.Points.Count - 1 Then
                 Return False
             End If
             seg.Add(p.Points(node - 1).Point, p.Points(node - 1).Bulge)
@@ -182,16 +182,16 @@ Public Class RadiusPlugin
             Return True
         End If
 
-        If node > CInt((p.Points.Count - 1)) Then
+        If node > p.Points.Count - 1 Then
             Return False
         End If
         If node = 0 Then
-            seg.Add(p.Points(CInt((p.Points.Count - 1))).Point, p.Points(CInt((p.Points.Count - 1))).Bulge)
+            seg.Add(p.Points(p.Points.Count - 1).Point, p.Points(p.Points.Count - 1).Bulge)
             seg.Add(p.Points(node).Point, p.Points(node).Bulge)
             seg.Add(p.Points(node + 1).Point, p.Points(node + 1).Bulge)
             Return True
         End If
-        If node = CInt((p.Points.Count - 1)) Then
+        If node = p.Points.Count - 1 Then
             seg.Add(p.Points(node - 1).Point, p.Points(node - 1).Bulge)
             seg.Add(p.Points(node).Point, p.Points(node).Bulge)
             seg.Add(p.Points(0).Point, p.Points(0).Bulge)
