@@ -84,7 +84,6 @@ Public Class RadiusPlugin
         Dim p2seg As New CamBam.CAD.Polyline
         Dim clicked As New Point3F
         Dim n As Integer
-        n = -1
 
         clicked.X = em.CurrentPoint.X
         clicked.Y = em.CurrentPoint.Y
@@ -107,7 +106,6 @@ Public Class RadiusPlugin
                 End If
             End If
         End If
-        n = -1
 
     End Sub
 
