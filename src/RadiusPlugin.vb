@@ -213,7 +213,7 @@ Public Class RadiusPlugin
             Return False
         End If
 
-        Dim pradius As New CamBam.CAD.Polyline
+        Dim pradius As CamBam.CAD.Polyline
         Try
             pradius = CamBam.CAD.Polyline.JoinPolylines(p2seg.CreateOffsetPolyline(r, 0.0001), 0.0001)
             pradius = CamBam.CAD.Polyline.JoinPolylines(pradius.CreateOffsetPolyline(-r, 0.0001), 0.0001)
